@@ -32,7 +32,6 @@ Module Result
         Dim strAmp As String
         Dim strResultSoundFile As String
         Dim strResultResponse As String
-E:
         On Error GoTo eh
         
         st = Nothing
